@@ -202,9 +202,11 @@ Public Class LanbeBexClass
                 Exit Function
             End If
 
-            ' BytesToRead is read right after the write with no wait, so the test fails unless the
-            ' reply is already buffered at this moment. A reply that would arrive later within
-            ' ReadTimeout is not considered.
+            ' Waits up to ReadTimeout for the reply; the test fails if none has arrived by then.
+            Dim Limit As Date = Now.AddMilliseconds(SK_SerialPort.ReadTimeout)
+            Do While SK_SerialPort.BytesToRead = 0 AndAlso Now < Limit
+                System.Threading.Thread.Sleep(10)
+            Loop
             If SK_SerialPort.BytesToRead = 0 Then
                 ConnectTest = False
                 Exit Function
@@ -344,9 +346,7 @@ Public Class LanbeBexClass
             Exit Function
         End If
         Dim Val As String
-        ' The field is chosen by MaxAxis, not by Axis. Every model sets MaxAxis to 2, so this
-        ' always takes the 10 characters starting at index 10 of the reply.
-        Val = Me.Get_Coordinate_Value(S, Me.MaxAxis)
+        Val = Me.Get_Coordinate_Value(S, Axis)
         ' No Try surrounds this call, so a field that is not an integer raises FormatException to
         ' the caller. A communication failure above returns 0, which looks the same as a real
         ' position of 0.
@@ -935,10 +935,9 @@ Public Class LanbeBexClass
     End Function
     Private Function _MoveRelativityByUnit(ByVal Unit As Integer, ByVal Axis As Integer, ByVal Value1 As Double) As String
         If Unit = 1 Then
-            ' The check compares the signed amount, so any negative value fails and is rejected
-            ' with a dialog; only unit 4 has no check. Minimums for FC_411 (Resol 50) are 50 for
-            ' unit 1, 0.05 for unit 2 and 0.0005 for unit 3.
-            If Value1 < Me.Resol Then
+            ' The check compares the amount's size; only unit 4 has no check. Minimums for FC_411
+            ' (Resol 50) are 50 for unit 1, 0.05 for unit 2 and 0.0005 for unit 3.
+            If Math.Abs(Value1) < Me.Resol Then
                 MessageBox.Show(" Value should be equal or bigger than resolution of controller", "Resolution Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 _MoveRelativityByUnit = ""
                 Exit Function
@@ -951,7 +950,7 @@ Public Class LanbeBexClass
                 _MoveRelativityByUnit = ""
             End If
         ElseIf Unit = 2 Then
-            If Value1 < Me.Resol / 1000 Then
+            If Math.Abs(Value1) < Me.Resol / 1000 Then
                 MessageBox.Show(" Value should be equal or bigger than resolution of controller", "Resolution Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 _MoveRelativityByUnit = ""
                 Exit Function
@@ -964,7 +963,7 @@ Public Class LanbeBexClass
                 _MoveRelativityByUnit = ""
             End If
         ElseIf Unit = 3 Then
-            If Value1 < Me.Resol / 100000 Then
+            If Math.Abs(Value1) < Me.Resol / 100000 Then
                 MessageBox.Show(" Value should be equal or bigger than resolution of controller", "Resolution Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 _MoveRelativityByUnit = ""
                 Exit Function
@@ -1010,9 +1009,9 @@ Public Class LanbeBexClass
     End Function
     Private Function _MoveAbsolutelyByUnit(ByVal Unit As Integer, ByVal Axis As Integer, ByVal Value1 As Integer) As String
         If Unit = 1 Then
-            ' Same signed comparison as the relative version. Value1 is an Integer here, and Resol
-            ' is at most 100, so for units 2 and 3 any amount of 1 or more passes.
-            If Value1 < Me.Resol Then
+            ' Same comparison of the size as the relative version. Value1 is an Integer here, and
+            ' Resol is at most 100, so for units 2 and 3 any amount of 1 or more passes.
+            If Math.Abs(Value1) < Me.Resol Then
                 MessageBox.Show(" Value should be equal or bigger than resolution of controller", "Resolution Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 _MoveAbsolutelyByUnit = ""
                 Exit Function
@@ -1025,7 +1024,7 @@ Public Class LanbeBexClass
                 _MoveAbsolutelyByUnit = ""
             End If
         ElseIf Unit = 2 Then
-            If Value1 < Me.Resol / 1000 Then
+            If Math.Abs(Value1) < Me.Resol / 1000 Then
                 MessageBox.Show(" Value should be equal or bigger than resolution of controller", "Resolution Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 _MoveAbsolutelyByUnit = ""
                 Exit Function
@@ -1038,7 +1037,7 @@ Public Class LanbeBexClass
                 _MoveAbsolutelyByUnit = ""
             End If
         ElseIf Unit = 3 Then
-            If Value1 < Me.Resol / 100000 Then
+            If Math.Abs(Value1) < Me.Resol / 100000 Then
                 MessageBox.Show(" Value should be equal or bigger than resolution of controller", "Resolution Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 _MoveAbsolutelyByUnit = ""
                 Exit Function
@@ -1074,7 +1073,7 @@ Public Class LanbeBexClass
                 Else
                     _Jog = "JY:W " & GetAxisDir2(Dir1) & Speed.ToString
                 End If
-            ElseIf Axis = 1 AndAlso Axis <= MaxAxis Then
+            ElseIf Axis >= 1 AndAlso Axis <= MaxAxis Then
                 If Speed = 10 Then
                     _Jog = "JY:" & Axis.ToString & " " & GetAxisDir2(Dir1) & "H"
                 Else
@@ -1098,7 +1097,7 @@ Public Class LanbeBexClass
     Private Function _ReturnLogicalOrigin(ByVal Axis As Integer) As String
         If Axis = 0 Then
             _ReturnLogicalOrigin = "R:W"
-        ElseIf Axis = 1 AndAlso Axis <= MaxAxis Then
+        ElseIf Axis >= 1 AndAlso Axis <= MaxAxis Then
             _ReturnLogicalOrigin = "R:" & Axis.ToString
         Else
             _ReturnLogicalOrigin = ""
@@ -1124,8 +1123,7 @@ Public Class LanbeBexClass
     ''' <remarks></remarks>
     Private Function _StopStage(ByVal Axis As Integer) As String
         If Axis = 0 Then
-            ' Axis 0 sends the same command as axis 1.
-            _StopStage = "L:1"
+            _StopStage = "L:W"
         ElseIf Axis >= 1 AndAlso Axis <= MaxAxis Then
             _StopStage = "L:" & Axis.ToString
         Else
@@ -1156,7 +1154,7 @@ Public Class LanbeBexClass
     Private Function _Speed(ByVal Axis As Integer, ByVal Fast As Double) As String
         ' Unlike _SpeedW, an out-of-range speed returns an empty string without showing a dialog.
         If (Fast < Me.MinSpeed) OrElse (Fast > Me.MaxSpeed) Then GoTo oErr
-        If Axis = 1 AndAlso Axis <= MaxAxis Then
+        If Axis >= 1 AndAlso Axis <= MaxAxis Then
             _Speed = "D:" & Axis.ToString & "F" & Math.Abs(Fast).ToString
         Else
             _Speed = ""
@@ -1267,6 +1265,12 @@ oErr:
         If retb = False Then
             Return False
         End If
+        'Read answer
+        Dim S As String = Nothing
+        retb = Me.SGRead(S)
+        If retb = False Then
+            Return False
+        End If
         'Check Ready
         retb = Me.Wait_Ready(0)
         If retb = False Then
@@ -1287,6 +1291,12 @@ oErr:
         End If
         'Write command
         retb = Me.SGWrite(Me._Status2)
+        If retb = False Then
+            Return False
+        End If
+        'Read answer
+        Dim S As String = Nothing
+        retb = Me.SGRead(S)
         If retb = False Then
             Return False
         End If
