@@ -1,25 +1,17 @@
 ' Test helper: starts the controller stand-in of stubs/ behind socat on a fresh pseudo-terminal path,
-' keeps the commands it receives, and stops it at the end.
+' gives a LanbeBexClass set to that path, and stops both at the end.
 Public Class StandIn
     Implements IDisposable
 
     Public ReadOnly Path As String = "/tmp/fc-" & Guid.NewGuid().ToString("N")
-    Public ReadOnly Received As New List(Of String)
     Public ReadOnly Stage As New LanbeBexClass
     Private ReadOnly Socat As Process
 
     Public Sub New(ParamArray Options As String())
         Dim exe As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "FcController.exe")
-        Dim info As New ProcessStartInfo("socat", "pty,raw,echo=0,link=" & Path & " ""EXEC:mono " & exe & " " & String.Join(" ", Options) & """")
+        Dim info As New ProcessStartInfo("bash", "-c ""exec socat pty,raw,echo=0,link=" & Path & " 'EXEC:mono " & exe & " " & String.Join(" ", Options) & "' 2>" & Path & ".log""")
         info.UseShellExecute = False
-        info.RedirectStandardError = True
         Socat = Process.Start(info)
-        AddHandler Socat.ErrorDataReceived, Sub(sender, e)
-                                                 SyncLock Received
-                                                     If e.Data IsNot Nothing Then Received.Add(e.Data)
-                                                 End SyncLock
-                                             End Sub
-        Socat.BeginErrorReadLine()
         Dim until As Date = Now.AddSeconds(10)
         Do Until IO.File.Exists(Path) OrElse Now > until
             Threading.Thread.Sleep(20)
@@ -27,10 +19,20 @@ Public Class StandIn
         Stage.PortName = Path
     End Sub
 
+    ' The commands the stand-in has received, after a round trip through the open port, so that every
+    ' command written before has reached it.
+    Public Function Received() As String()
+        Dim S As String = Nothing
+        Stage.SGWrite("MODEL:")
+        Stage.SGRead(S)
+        Return IO.File.ReadAllLines(Path & ".log")
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Stage.PortClose()
         Socat.Kill()
         Socat.WaitForExit()
         IO.File.Delete(Path)
+        IO.File.Delete(Path & ".log")
     End Sub
 End Class
