@@ -783,7 +783,7 @@ Public Class LanbeBexClass
         Dim e As Exception
         Try
             'Check CTS not ready 
-            If SK_SerialPort.CtsHolding = True Then
+            If SK_SerialPort.CtsHolding = False Then
                 'Error Message
                 If Language Then
                     ErrMsg = "送信時にエラーが発生しました。"
@@ -943,9 +943,9 @@ Public Class LanbeBexClass
                 Exit Function
             End If
             If Axis = 1 Then
-                _MoveRelativityByUnit = "M:1" & GetAxisDir(Value1) & "N" & Math.Abs(Value1).ToString
+                _MoveRelativityByUnit = "M:1" & GetAxisDir(Value1) & "N" & Math.Abs(Value1).ToString("0.##########", System.Globalization.CultureInfo.InvariantCulture)
             ElseIf Axis >= 1 AndAlso Axis <= MaxAxis Then
-                _MoveRelativityByUnit = "M:" & Axis.ToString & GetAxisDir(Value1) & "N" & Math.Abs(Value1).ToString
+                _MoveRelativityByUnit = "M:" & Axis.ToString & GetAxisDir(Value1) & "N" & Math.Abs(Value1).ToString("0.##########", System.Globalization.CultureInfo.InvariantCulture)
             Else
                 _MoveRelativityByUnit = ""
             End If
@@ -956,9 +956,9 @@ Public Class LanbeBexClass
                 Exit Function
             End If
             If Axis = 1 Then
-                _MoveRelativityByUnit = "M:1" & GetAxisDir(Value1) & "U" & Math.Abs(Value1).ToString
+                _MoveRelativityByUnit = "M:1" & GetAxisDir(Value1) & "U" & Math.Abs(Value1).ToString("0.##########", System.Globalization.CultureInfo.InvariantCulture)
             ElseIf Axis >= 1 AndAlso Axis <= MaxAxis Then
-                _MoveRelativityByUnit = "M:" & Axis.ToString & GetAxisDir(Value1) & "U" & Math.Abs(Value1).ToString
+                _MoveRelativityByUnit = "M:" & Axis.ToString & GetAxisDir(Value1) & "U" & Math.Abs(Value1).ToString("0.##########", System.Globalization.CultureInfo.InvariantCulture)
             Else
                 _MoveRelativityByUnit = ""
             End If
@@ -969,17 +969,17 @@ Public Class LanbeBexClass
                 Exit Function
             End If
             If Axis = 1 Then
-                _MoveRelativityByUnit = "M:1" & GetAxisDir(Value1) & "M" & Math.Abs(Value1).ToString
+                _MoveRelativityByUnit = "M:1" & GetAxisDir(Value1) & "M" & Math.Abs(Value1).ToString("0.##########", System.Globalization.CultureInfo.InvariantCulture)
             ElseIf Axis >= 1 AndAlso Axis <= MaxAxis Then
-                _MoveRelativityByUnit = "M:" & Axis.ToString & GetAxisDir(Value1) & "M" & Math.Abs(Value1).ToString
+                _MoveRelativityByUnit = "M:" & Axis.ToString & GetAxisDir(Value1) & "M" & Math.Abs(Value1).ToString("0.##########", System.Globalization.CultureInfo.InvariantCulture)
             Else
                 _MoveRelativityByUnit = ""
             End If
         ElseIf Unit = 4 Then
             If Axis = 1 Then
-                _MoveRelativityByUnit = "M:1" & GetAxisDir(Value1) & "D" & Math.Abs(Value1).ToString
+                _MoveRelativityByUnit = "M:1" & GetAxisDir(Value1) & "D" & Math.Abs(Value1).ToString("0.##########", System.Globalization.CultureInfo.InvariantCulture)
             ElseIf Axis >= 1 AndAlso Axis <= MaxAxis Then
-                _MoveRelativityByUnit = "M:" & Axis.ToString & GetAxisDir(Value1) & "D" & Math.Abs(Value1).ToString
+                _MoveRelativityByUnit = "M:" & Axis.ToString & GetAxisDir(Value1) & "D" & Math.Abs(Value1).ToString("0.##########", System.Globalization.CultureInfo.InvariantCulture)
             Else
                 _MoveRelativityByUnit = ""
             End If
@@ -1142,10 +1142,7 @@ Public Class LanbeBexClass
         End If
 
         If Axis = 0 Then
-            ' Double.ToString follows the current culture and the general format. The decimal
-            ' separator therefore depends on machine settings, and very small values come out in
-            ' exponent form, e.g. 0.00001 as "1E-05".
-            _SpeedW = "D:WF" & Math.Abs(Fast1).ToString & "F" & Math.Abs(Fast2).ToString
+            _SpeedW = "D:WF" & Math.Abs(Fast1).ToString("0.##########", System.Globalization.CultureInfo.InvariantCulture) & "F" & Math.Abs(Fast2).ToString("0.##########", System.Globalization.CultureInfo.InvariantCulture)
         Else
             _SpeedW = ""
         End If
@@ -1155,7 +1152,7 @@ Public Class LanbeBexClass
         ' Unlike _SpeedW, an out-of-range speed returns an empty string without showing a dialog.
         If (Fast < Me.MinSpeed) OrElse (Fast > Me.MaxSpeed) Then GoTo oErr
         If Axis >= 1 AndAlso Axis <= MaxAxis Then
-            _Speed = "D:" & Axis.ToString & "F" & Math.Abs(Fast).ToString
+            _Speed = "D:" & Axis.ToString & "F" & Math.Abs(Fast).ToString("0.##########", System.Globalization.CultureInfo.InvariantCulture)
         Else
             _Speed = ""
         End If
@@ -1192,25 +1189,25 @@ oErr:
                 _SpeedByUnit = ""
                 Exit Function
             End If
-            _SpeedByUnit = "D:" & Axis.ToString & "N" & Math.Abs(Fast).ToString
+            _SpeedByUnit = "D:" & Axis.ToString & "N" & Math.Abs(Fast).ToString("0.##########", System.Globalization.CultureInfo.InvariantCulture)
         ElseIf Unit = 2 Then
             If (Fast < Me.MinSpeed) OrElse (Fast > Me.MaxSpeed) Then
                 _SpeedByUnit = ""
                 Exit Function
             End If
-            _SpeedByUnit = "D:" & Axis.ToString & "U" & Math.Abs(Fast).ToString
+            _SpeedByUnit = "D:" & Axis.ToString & "U" & Math.Abs(Fast).ToString("0.##########", System.Globalization.CultureInfo.InvariantCulture)
         ElseIf Unit = 3 Then
             If (Fast < Me.MinSpeed) OrElse (Fast > Me.MaxSpeed) Then
                 _SpeedByUnit = ""
                 Exit Function
             End If
-            _SpeedByUnit = "D:" & Axis.ToString & "M" & Math.Abs(Fast).ToString
+            _SpeedByUnit = "D:" & Axis.ToString & "M" & Math.Abs(Fast).ToString("0.##########", System.Globalization.CultureInfo.InvariantCulture)
         ElseIf Unit = 4 Then
             If (Fast < Me.MinSpeed) OrElse (Fast > Me.MaxSpeed) Then
                 _SpeedByUnit = ""
                 Exit Function
             End If
-            _SpeedByUnit = "D:" & Axis.ToString & "D" & Math.Abs(Fast).ToString
+            _SpeedByUnit = "D:" & Axis.ToString & "D" & Math.Abs(Fast).ToString("0.##########", System.Globalization.CultureInfo.InvariantCulture)
         Else
             _SpeedByUnit = ""
         End If

@@ -33,7 +33,7 @@ Module FcController
     ReadOnly Axes() As Axis = {New Axis, New Axis}
     ReadOnly NmPerPulse As New Dictionary(Of String, Double) From {
         {"FC-911", 1}, {"FC-611", 5}, {"FC-511", 10}, {"FC-411", 50}, {"FC-111", 100}}
-    Const Amount As String = "([+-]?)([PFNUMD])([0-9.]+(?:E[+-]?[0-9]+)?)"
+    Const Amount As String = "([+-]?)([PFNUMD])([0-9.]+)"
     Dim Model As String = "FC-411"
     Dim Mode As String = "LOCAL"
     Dim Delimiter As String = vbCrLf

@@ -1,8 +1,8 @@
 /* Stand-in for a serial cable's modem lines, for the tests and the example only: not part of the library.
  * Mono's SerialPort sets DTR and RTS and reads CTS with the modem-line ioctls, which a pseudo-terminal
  * refuses with ENOTTY. Built into a shared object and put into LD_PRELOAD of the mono process that opens
- * the port, it makes those four requests succeed where they fail so, and TIOCMGET reads every line as off
- * (a three-wire cable). Every other call passes through unchanged. */
+ * the port, it makes those four requests succeed where they fail so, and TIOCMGET reads CTS, the
+ * controller's ready signal, as on and every other line as off. Every other call passes through unchanged. */
 #define _GNU_SOURCE
 #include <dlfcn.h>
 #include <errno.h>
@@ -25,7 +25,7 @@ int ioctl(int fd, unsigned long request, ...)
     if (rc == -1 && errno == ENOTTY &&
         (request == TIOCMGET || request == TIOCMSET || request == TIOCMBIS || request == TIOCMBIC)) {
         if (request == TIOCMGET)
-            *(int *)arg = 0;
+            *(int *)arg = TIOCM_CTS;
         return 0;
     }
     return rc;
