@@ -1160,7 +1160,7 @@ Public Class LanbeBexClass
 oErr:
         _Speed = ""
     End Function
-    Public Function Jog(ByVal Axis As Integer, ByVal Dir_Renamed As Boolean, ByVal Speed As Integer) As Boolean
+    Public Function Jog(ByVal Axis As Integer, ByVal Dir1 As Boolean, ByVal Speed As Integer) As Boolean
         'Check Ready
         Dim retb As Boolean
         retb = Me.Wait_Ready(Axis)
@@ -1168,7 +1168,7 @@ oErr:
             Return False
         End If
         'Jog Positive
-        retb = Me.SGWrite(Me._Jog(Axis, Dir_Renamed, Speed))
+        retb = Me.SGWrite(Me._Jog(Axis, Dir1, Speed))
         If retb = False Then
             Return False
         End If
