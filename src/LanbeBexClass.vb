@@ -170,10 +170,8 @@ Public Class LanbeBexClass
     ''' Next
     ''' </remarks>
     Public Function GetPortNames() As String()
-        Dim S As String()
         ' The list comes from the system and can be empty.
-        S = SerialPort.GetPortNames()
-        Return S
+        Return SerialPort.GetPortNames()
     End Function
     ''' <summary>
     ''' 通信テストを行う
@@ -293,9 +291,6 @@ Public Class LanbeBexClass
                             Exit Function
                     End Select
                 End If
-
-                Dim reb As Boolean
-                reb = True
             Loop
         Catch ex As Exception
             Wait_Ready = False
@@ -345,12 +340,10 @@ Public Class LanbeBexClass
             GetPosition = 0
             Exit Function
         End If
-        Dim Val As String
-        Val = Me.Get_Coordinate_Value(S, Axis)
         ' No Try surrounds this call, so a field that is not an integer raises FormatException to
         ' the caller. A communication failure above returns 0, which looks the same as a real
         ' position of 0.
-        GetPosition = Integer.Parse(Val)
+        GetPosition = Integer.Parse(Me.Get_Coordinate_Value(S, Axis))
     End Function
 
 #Region "移動(単一値)"
@@ -1347,8 +1340,7 @@ oErr:
             ' Axis 0 keeps the commas, so this text holds both coordinates rather than a single
             ' number.
             q = Qstatus.Substring(0, chkPoint)
-            Dim s2 As String = q.Replace(" ", "")
-            Get_Coordinate_Value = s2
+            Get_Coordinate_Value = q.Replace(" ", "")
         Else
             'ABS REL等の半角スペースを削除
             q = Qstatus.Substring(chkPoint - 1, 10)
