@@ -713,14 +713,13 @@ Public Class LanbeBexClass
     ''' 通信を行う前にOpen処理が必要になります.
     ''' </remarks>
     Public Function SGOpen() As Boolean
-        Dim e As Exception
         Try
             'Open Port If Port isn't opened
             If SK_SerialPort.IsOpen = False Then
                 SK_SerialPort.Open()
             End If
             Return True
-        Catch e
+        Catch ex As Exception
             If Language Then
                 ErrMsg = "デバイスOPEN時にエラーが発生しました。"
                 ErrTitle = "通信エラー"
@@ -743,14 +742,13 @@ Public Class LanbeBexClass
     ''' 通信が終了した際に、Close処理を実行してください.
     ''' </remarks>
     Public Function SGClose() As Boolean
-        Dim e As Exception
         Try
             'Close Port If Port is opened
             If SK_SerialPort.IsOpen = True Then
                 SK_SerialPort.Close()
             End If
             Return True
-        Catch e
+        Catch ex As Exception
             If Language Then
                 ErrMsg = "デバイスCLOSE時にエラーが発生しました。"
                 ErrTitle = "通信エラー"
@@ -773,7 +771,6 @@ Public Class LanbeBexClass
     ''' 本関数の内部で,終端文字の処理を行いますので,終端文字を付加する必要はありません.
     ''' </remarks>
     Public Function SGWrite(ByVal Wcmd As String) As Boolean
-        Dim e As Exception
         Try
             'Check CTS not ready 
             If SK_SerialPort.CtsHolding = False Then
@@ -797,7 +794,7 @@ Public Class LanbeBexClass
             ' built without a terminator.
             SK_SerialPort.WriteLine(Wcmd)
             SGWrite = True
-        Catch e
+        Catch ex As Exception
             'An Error has occured.
             If Language Then
                 ErrMsg = "送信時にエラーが発生しました。"
@@ -821,14 +818,13 @@ Public Class LanbeBexClass
     ''' 尚,Rcmdは処理後,受信データが格納されているので,変数から取り出してください.</para>
     ''' </remarks>
     Public Function SGRead(ByRef Rcmd As String) As Boolean
-        Dim e As Exception
         Try
             ' ReadLine blocks until NewLine arrives or ReadTimeout elapses (5000 ms by default). A
             ' timeout lands in the Catch, so a silent controller costs one dialog per read. The
             ' returned text excludes the terminator.
             Rcmd = SK_SerialPort.ReadLine()
             Return True
-        Catch e
+        Catch ex As Exception
             'An Error has occured.
             If Language Then
                 ErrMsg = "受信時にエラーが発生しました。"
